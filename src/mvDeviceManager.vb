@@ -18,7 +18,7 @@ Friend Module mvDeviceManager
     ''' <summary>
     ''' Declare passes strings as ANSI by default.
     ''' </summary>
-    Public Declare Function DMR_GetDevice Lib "mvDeviceManager" (ByRef hDev As Integer, ByVal searchMode As TDMR_DeviceSearchMode, ByRef pSearchString As String, ByVal devNr As Integer, ByVal wildcard As Char) As TDMR_ERROR
+    Public Declare Function DMR_GetDevice Lib "mvDeviceManager" (ByRef hDev As Integer, ByVal searchMode As TDMR_DeviceSearchMode, ByVal pSearchString As String, ByVal devNr As Integer, ByVal wildcard As Char) As TDMR_ERROR
     Public Declare Function DMR_OpenDevice Lib "mvDeviceManager" (ByVal hDev As Integer, ByRef hDrv As Integer) As TDMR_ERROR
     Public Declare Function DMR_CloseDevice Lib "mvDeviceManager" (ByVal hDev As Integer, ByVal p1 As Integer) As TDMR_ERROR
     Public Declare Function DMR_Close Lib "mvDeviceManager" () As TDMR_ERROR
@@ -80,7 +80,7 @@ Friend Module mvDeviceManager
         ibpfMono14 = 8
         ibpfRGB888Packed = 9
     End Enum
-    Public Declare Function DMR_GetImageRequestBufferChannelData Lib "mvDeviceManager" (ByVal hDev As Integer, ByVal requestNr As Integer, ByVal channelNr As Integer, ByRef channelOffset As Integer, ByRef linePitch As Integer, ByRef pixelPitch As Integer, ByRef channelDesc As String, ByVal channelDescSize As Integer) As TDMR_ERROR
+    Public Declare Function DMR_GetImageRequestBufferChannelData Lib "mvDeviceManager" (ByVal hDev As Integer, ByVal requestNr As Integer, ByVal channelNr As Integer, ByRef channelOffset As Integer, ByRef linePitch As Integer, ByRef pixelPitch As Integer, ByVal channelDesc As String, ByVal channelDescSize As Integer) As TDMR_ERROR
     ''' <summary>
     ''' The buffer goes as its first element by reference, so the library receives the array's start
     ''' address; the array must hold at least bufSize bytes.
