@@ -33,11 +33,19 @@ static int isFrame(const struct dirent *e)
     return n > 4 && strcmp(e->d_name + n - 4, ".pgm") == 0;
 }
 
-/* The frame files in name order; the caller frees the list. */
-static int frames(struct dirent ***list)
+/* The number of frame files; with path, also the path of frame i in name order, counted round. */
+static int frames(int i, char *path, size_t room)
 {
-    int n = scandir(folder, list, isFrame, alphasort);
-    return n < 0 ? 0 : n;
+    struct dirent **list;
+    int n = scandir(folder, &list, isFrame, alphasort);
+    if (n <= 0)
+        return 0;
+    if (path)
+        snprintf(path, room, "%s/%s", folder, list[i % n]->d_name);
+    for (int k = 0; k < n; k++)
+        free(list[k]);
+    free(list);
+    return n;
 }
 
 static int matches(const char *s, const char *p, char wildcard)
@@ -129,19 +137,13 @@ int DMR_Close(void)
 
 int DMR_GetDevice(int *hDev, int searchMode, const char *pSearchString, int devNr, char wildcard)
 {
-    struct dirent **list;
     if (!initialized)
         return DMR_NOT_INITIALIZED;
     if (searchMode != dmdsmSerial)
         return DMR_INVALID_PARAMETER;
     const char *setting = getenv("MV_CAMERA_FRAMES");
     snprintf(folder, sizeof folder, "%s", setting ? setting : "");
-    int n = setting ? frames(&list) : 0;
-    for (int i = 0; i < n; i++)
-        free(list[i]);
-    if (n)
-        free(list);
-    found = n > 0 && devNr == 0 && matches(serial, pSearchString, wildcard);
+    found = frames(0, NULL, 0) > 0 && devNr == 0 && matches(serial, pSearchString, wildcard);
     if (!found)
         return DMR_DEV_NOT_FOUND;
     *hDev = HDEV;
@@ -174,7 +176,6 @@ int DMR_CloseDevice(int hDrv, int hDev)
 
 int DMR_ImageRequestSingle(int hDrv, int requestCtrl, int *pRequestUsed)
 {
-    struct dirent **list;
     char path[8192];
     int err = checkDriver(hDrv), r = 0;
     if (err != DMR_NO_ERROR)
@@ -183,14 +184,10 @@ int DMR_ImageRequestSingle(int hDrv, int requestCtrl, int *pRequestUsed)
         r++;
     if (r == REQUESTS)
         return DEV_NO_FREE_REQUEST_AVAILABLE;
-    int n = frames(&list);
+    int n = frames(nextFrame, path, sizeof path);
     if (n == 0)
         return DEV_INTERNAL_ERROR;
-    snprintf(path, sizeof path, "%s/%s", folder, list[nextFrame % n]->d_name);
     nextFrame = (nextFrame + 1) % n;
-    for (int i = 0; i < n; i++)
-        free(list[i]);
-    free(list);
     if (!readFrame(path, r))
         return DEV_INTERNAL_ERROR;
     req[r].state = QUEUED;
