@@ -54,6 +54,11 @@ Public Class MainFormTests
         End Using
     End Sub
 
+    Private Shared Sub InitOpensTheCamera(form As MainForm)
+        form.InitBtn.PerformClick()
+        Assert.Equal("False True True True", Buttons(form))
+    End Sub
+
     <Fact>
     Public Sub StartEnablesOnlyInit()
         WithForm(1, Sub(form) Assert.Equal("True False False False", Buttons(form)))
@@ -61,10 +66,7 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub InitOpensTheCameraAndWithoutOneChangesNothing()
-        WithForm(1, Sub(form)
-                        form.InitBtn.PerformClick()
-                        Assert.Equal("False True True True", Buttons(form))
-                    End Sub)
+        WithForm(1, AddressOf InitOpensTheCamera)
         WithForm(1, Sub(form)
                         Environment.SetEnvironmentVariable("MV_CAMERA_FRAMES", Nothing)
                         form.InitBtn.PerformClick()
@@ -100,8 +102,7 @@ Public Class MainFormTests
                         form.SnapBtn.PerformClick()
                         form.CloseBtn.PerformClick()
                         Assert.Equal("True False False False", Buttons(form))
-                        form.InitBtn.PerformClick()
-                        Assert.Equal("False True True True", Buttons(form))
+                        InitOpensTheCamera(form)
                     End Sub)
     End Sub
 
@@ -111,10 +112,7 @@ Public Class MainFormTests
                         form.InitBtn.PerformClick()
                         form.SnapBtn.PerformClick()
                     End Sub)
-        WithForm(1, Sub(form)
-                        form.InitBtn.PerformClick()
-                        Assert.Equal("False True True True", Buttons(form))
-                    End Sub)
+        WithForm(1, AddressOf InitOpensTheCamera)
     End Sub
 
     <Fact>
