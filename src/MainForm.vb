@@ -124,7 +124,7 @@ Friend Class MainForm
             mvDeviceManager.DMR_ImageRequestUnlock(hDrv, currRequest)
             currRequest = -1
         End If
-        errMsg = mvDeviceManager.DMR_CloseDevice(hDrv, hDev)
+        errMsg = mvDeviceManager.DMR_CloseDevice(hDev, hDrv)
 
         InitBtn.Enabled = True
         CloseBtn.Enabled = False

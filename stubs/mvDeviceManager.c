@@ -164,7 +164,7 @@ int DMR_OpenDevice(int hDev, int *hDrv)
     return DMR_NO_ERROR;
 }
 
-int DMR_CloseDevice(int hDrv, int hDev)
+int DMR_CloseDevice(int hDev, int hDrv)
 {
     int err = checkDriver(hDrv);
     if (err == DMR_NO_ERROR && hDev != HDEV)
