@@ -20,14 +20,14 @@ Friend Module mvDeviceManager
     ''' </summary>
     Public Declare Function DMR_GetDevice Lib "mvDeviceManager" (ByRef hDev As Integer, ByVal searchMode As TDMR_DeviceSearchMode, ByVal pSearchString As String, ByVal devNr As Integer, ByVal wildcard As Char) As TDMR_ERROR
     Public Declare Function DMR_OpenDevice Lib "mvDeviceManager" (ByVal hDev As Integer, ByRef hDrv As Integer) As TDMR_ERROR
-    Public Declare Function DMR_CloseDevice Lib "mvDeviceManager" (ByVal hDev As Integer, ByVal p1 As Integer) As TDMR_ERROR
+    Public Declare Function DMR_CloseDevice Lib "mvDeviceManager" (ByVal hDev As Integer, ByVal hDrv As Integer) As TDMR_ERROR
     Public Declare Function DMR_Close Lib "mvDeviceManager" () As TDMR_ERROR
-    Public Declare Function DMR_ImageRequestSingle Lib "mvDeviceManager" (ByVal hDev As Integer, ByVal requestCtrl As Integer, ByRef pRequestUsed As Integer) As TDMR_ERROR
-    Public Declare Function DMR_ImageRequestWaitFor Lib "mvDeviceManager" (ByVal hDev As Integer, ByVal timeout_ms As Integer, ByVal queueNr As Integer, ByRef requestNr As Integer) As TDMR_ERROR
+    Public Declare Function DMR_ImageRequestSingle Lib "mvDeviceManager" (ByVal hDrv As Integer, ByVal requestCtrl As Integer, ByRef pRequestUsed As Integer) As TDMR_ERROR
+    Public Declare Function DMR_ImageRequestWaitFor Lib "mvDeviceManager" (ByVal hDrv As Integer, ByVal timeout_ms As Integer, ByVal queueNr As Integer, ByRef requestNr As Integer) As TDMR_ERROR
     ''' <summary>
     ''' ByRef parameters are outputs; a caller passing a literal 0 discards that value.
     ''' </summary>
-    Public Declare Function DMR_GetImageRequestBufferData Lib "mvDeviceManager" (ByVal hDev As Integer, ByVal requestNr As Integer, ByRef bytesPerPixel As Integer, ByRef channelCount As Integer, ByRef height As Integer, ByRef width As Integer, ByRef size As Integer, ByRef pixelFormat As TImageBufferPixelFormat, ByRef pData As Integer) As TDMR_ERROR
+    Public Declare Function DMR_GetImageRequestBufferData Lib "mvDeviceManager" (ByVal hDrv As Integer, ByVal requestNr As Integer, ByRef bytesPerPixel As Integer, ByRef channelCount As Integer, ByRef height As Integer, ByRef width As Integer, ByRef size As Integer, ByRef pixelFormat As TImageBufferPixelFormat, ByRef pData As Integer) As TDMR_ERROR
     ''' <summary>
     ''' Zero is success and every failure is negative, from -2100 down; -2127 has no name here, so a
     ''' returned value can match none of these.
@@ -80,15 +80,15 @@ Friend Module mvDeviceManager
         ibpfMono14 = 8
         ibpfRGB888Packed = 9
     End Enum
-    Public Declare Function DMR_GetImageRequestBufferChannelData Lib "mvDeviceManager" (ByVal hDev As Integer, ByVal requestNr As Integer, ByVal channelNr As Integer, ByRef channelOffset As Integer, ByRef linePitch As Integer, ByRef pixelPitch As Integer, ByVal channelDesc As String, ByVal channelDescSize As Integer) As TDMR_ERROR
+    Public Declare Function DMR_GetImageRequestBufferChannelData Lib "mvDeviceManager" (ByVal hDrv As Integer, ByVal requestNr As Integer, ByVal channelNr As Integer, ByRef channelOffset As Integer, ByRef linePitch As Integer, ByRef pixelPitch As Integer, ByVal channelDesc As String, ByVal channelDescSize As Integer) As TDMR_ERROR
     ''' <summary>
     ''' The buffer goes as its first element by reference, so the library receives the array's start
     ''' address; the array must hold at least bufSize bytes.
     ''' </summary>
-    Public Declare Function DMR_GetImageRequestBufferImageData Lib "mvDeviceManager" (ByVal hDev As Integer, ByVal requestNr As Integer, ByVal xOff As Integer, ByVal yOff As Integer, ByVal width As Integer, ByVal height As Integer, ByRef buffer As Byte, ByVal bufSize As Integer) As TDMR_ERROR
-    Public Declare Function DMR_SetImageRequestBufferImageData Lib "mvDeviceManager" (ByVal hDev As Integer, ByVal requestNr As Integer, ByVal xOff As Integer, ByVal yOff As Integer, ByVal width As Integer, ByVal height As Integer, ByRef buffer As Byte, ByVal bufSize As Integer) As TDMR_ERROR
+    Public Declare Function DMR_GetImageRequestBufferImageData Lib "mvDeviceManager" (ByVal hDrv As Integer, ByVal requestNr As Integer, ByVal xOff As Integer, ByVal yOff As Integer, ByVal width As Integer, ByVal height As Integer, ByRef buffer As Byte, ByVal bufSize As Integer) As TDMR_ERROR
+    Public Declare Function DMR_SetImageRequestBufferImageData Lib "mvDeviceManager" (ByVal hDrv As Integer, ByVal requestNr As Integer, ByVal xOff As Integer, ByVal yOff As Integer, ByVal width As Integer, ByVal height As Integer, ByRef buffer As Byte, ByVal bufSize As Integer) As TDMR_ERROR
     ''' <summary>
     ''' Returns the request to the library; its number must not be used afterwards.
     ''' </summary>
-    Public Declare Function DMR_ImageRequestUnlock Lib "mvDeviceManager" (ByVal hDev As Integer, ByVal requestNr As Integer) As TDMR_ERROR
+    Public Declare Function DMR_ImageRequestUnlock Lib "mvDeviceManager" (ByVal hDrv As Integer, ByVal requestNr As Integer) As TDMR_ERROR
 End Module
