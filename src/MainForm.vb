@@ -63,7 +63,7 @@ Friend Class MainForm
     ''' Device teardown only runs while CloseBtn is enabled, the state after a successful open. A
     ''' held request is unlocked before the device closes. DMR_Close runs in every case.
     ''' </summary>
-    Private Sub MainForm_Close(ByVal eventSender As System.Object, ByVal eventArgs As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub MainForm_Closing(ByVal eventSender As System.Object, ByVal eventArgs As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         mvDisplay.mvDispDeinit(pDisp)
         If CloseBtn.Enabled = True Then
             If currRequest <> -1 Then
