@@ -156,8 +156,8 @@ Friend Class MainForm
             mvDeviceManager.DMR_GetImageRequestBufferData(hDrv, currRequest, 0, 0, height, width, 0, TImageBufferPixelFormat.ibpfRaw, pData)
             mvDeviceManager.DMR_GetImageRequestBufferChannelData(hDrv, currRequest, 0, 0, linePitch, pixelPitch, channelDesc, Len(channelDesc))
             ' Pixel pitch is in bytes, so 1 byte per pixel gives 8 bits per pixel.
-            mvDisplay.mvDispSetImage(CInt(pDisp), CInt(pData), width, height, pixelPitch * 8, linePitch)
-            mvDisplay.mvDispUpdate(CInt(pDisp))
+            mvDisplay.mvDispSetImage(pDisp, pData, width, height, pixelPitch * 8, linePitch)
+            mvDisplay.mvDispUpdate(pDisp)
         End If
 
     End Sub
@@ -179,12 +179,12 @@ Friend Class MainForm
 
             For x = 0 To bufSize
                 ' Not flips every bit of a byte: 0 becomes 255, 200 becomes 55.
-                image_buffer(x) = CByte(Not image_buffer(x))
+                image_buffer(x) = Not image_buffer(x)
             Next
 
             mvDeviceManager.DMR_SetImageRequestBufferImageData(hDrv, currRequest, 0, 0, width, height, image_buffer(0), bufSize)
 
-            mvDisplay.mvDispUpdate(CInt(pDisp))
+            mvDisplay.mvDispUpdate(pDisp)
         End If
 
     End Sub
